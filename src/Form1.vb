@@ -197,8 +197,7 @@ Public Class frmUSB
         StopButton.Enabled = False
         FastMode = False
 
-        ' This replaces the 64-byte array with a two-element one. Index 1 still takes the command.
-        BufferOut = {0, &HA}
+        BufferOut(1) = &HA
         WriteOut()
         StopkyTimer.Stop()
 
@@ -233,8 +232,8 @@ Public Class GlobalVariables
 
     ''' <summary>
     ''' Joins two bytes, ch1 low and ch2 high. If bit 7 of ch2 is set, the result is the raw 16-bit
-    ''' value minus 65535. For example, 0xFE,0xFF gives 65534 - 65535 = -1, and 0x00,0x80 gives
-    ''' -32767.
+    ''' value minus 65536. For example, 0xFE,0xFF gives 65534 - 65536 = -2, and 0x00,0x80 gives
+    ''' -32768.
     ''' </summary>
     Public Shared Function getInt(ch1 As Byte, ch2 As Byte) As Integer
         Dim DataFromAcc(0) As Int32
@@ -251,7 +250,7 @@ Public Class GlobalVariables
         System.Buffer.SetByte(DataFromAcc, 1, ch2)
 
         If Negative Then
-            DataFromAcc(0) = minusOne(0) - DataFromAcc(0)
+            DataFromAcc(0) = minusOne(0) - DataFromAcc(0) + 1
             DataFromAcc(0) = 0 - DataFromAcc(0)
         End If
 
