@@ -51,6 +51,7 @@ Public Class frmUSB
         ByVal e As System.Windows.Forms.FormClosedEventArgs) _
         Handles Me.FormClosed
 
+        If FastMode Then StopButton_Click(StopButton, EventArgs.Empty)
         DisconnectFromHID()
 
     End Sub
@@ -70,6 +71,7 @@ Public Class frmUSB
 
         If (hidGetVendorID(pHandle) = VendorID And hidGetProductID(pHandle) = ProductID) Then
             hidSetReadNotify(hidGetHandle(VendorID, ProductID), False)
+            If FastMode Then StopButton_Click(StopButton, EventArgs.Empty)
             TextBoxInfo.Text = "zarizeni neni k dispozici"
             ConnectButton.Enabled = False
             StartButton.Enabled = False

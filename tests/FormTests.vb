@@ -104,6 +104,14 @@ Public Class FormTests
         Assert.True(TimeSpan.Parse(Find("TimeBox").Text) > TimeSpan.Zero)
         Assert.True(Find("StartButton").Enabled)
         Assert.False(Find("StopButton").Enabled)
+
+        ' Closing the window while recording keeps the rows.
+        Click("StartButton")
+        Send("00 00 00 12")
+        Shows("XaxisBox", "18")
+        Form.Close()
+        Dim last As String = Directory.GetFiles(Folder, "Data_*.txt").Max()
+        Assert.Matches("^\d\d:\d\d:\d\d(\.\d+)?;1;18;0;0$", Assert.Single(File.ReadAllLines(last)))
     End Sub
 
     <Fact>
@@ -111,12 +119,17 @@ Public Class FormTests
         Plug("04D8 003F")
         Send("00 B1 00 05")
         Shows("XaxisBox", "5")
+        Click("StartButton")
+        Send("00 00 00 06")
+        Shows("XaxisBox", "6")
         File.Delete(Device)
         Shows("TextBoxInfo", "zarizeni neni k dispozici")
         Assert.False(Find("ConnectButton").Enabled)
         Assert.False(Find("StartButton").Enabled)
         Assert.False(Find("StopButton").Enabled)
         Assert.Equal({"?", "?", "?"}, {Find("XaxisBox").Text, Find("YaxisBox").Text, Find("ZaxisBox").Text})
+        ' The recording ends with the module: its row is in the file.
+        Assert.Matches(";1;6;0;0$", Assert.Single(File.ReadAllLines(Assert.Single(Directory.GetFiles(Folder, "Data_*.txt")))))
     End Sub
 
     ' The device file appears whole, as a module plugs in.
