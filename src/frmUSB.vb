@@ -31,7 +31,7 @@ Public Class frmUSB
 
 #Region "Form Procedures"
 
-    Private Sub Form1_Load( _
+    Private Sub frmUSB_Load( _
         ByVal sender As System.Object, _
         ByVal e As System.EventArgs) _
         Handles MyBase.Load
@@ -47,7 +47,7 @@ Public Class frmUSB
         CleanOutBuffer()
     End Sub
 
-    Private Sub Form1_FormClosed(ByVal sender As Object, _
+    Private Sub frmUSB_FormClosed(ByVal sender As Object, _
         ByVal e As System.Windows.Forms.FormClosedEventArgs) _
         Handles Me.FormClosed
 
