@@ -38,8 +38,7 @@ Public Class frmUSB
 
         'Call the sub that attempts to find the device.
         'Pass a reference to this form so messages can be sent.
-        Dim myform As System.Windows.Forms.Form = Me
-        ConnectToHID(myform)
+        ConnectToHID(Me)
         StartButton.Enabled = False
         StopButton.Enabled = False
         TextBoxInfo.Text = "zarizeni neni pripojeno"
@@ -84,7 +83,6 @@ Public Class frmUSB
     End Sub
 
     Public Sub OnChanged()
-        Dim var As Integer = hidGetHandle(VendorID, ProductID)
         ' Read notifications are turned on here and turned off again in OnUnplugged.
         hidSetReadNotify(hidGetHandle(VendorID, ProductID), True)
     End Sub
@@ -136,7 +134,6 @@ Public Class frmUSB
         DataFromAcc(0) = &H0
         DataFromAcc(1) = &H0
         Dim Xaxis, Yaxis, Zaxis As Integer
-        Dim StringField() As String
 
         If AccData(1) = &HB1 Then
             TextBoxInfo.Text = "Slow read"
